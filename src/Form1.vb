@@ -91,7 +91,7 @@ Public Class Form1
 
     Private Sub BackgroundWorkerExportAll_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorkerExportAll.RunWorkerCompleted
 
-        ' Only failures raised outside AllCsvExport's Try reach this branch.
+        ' Every failure of AllCsvExport reaches this branch.
         If e.Error IsNot Nothing Then
             Dim rt As MsgBoxResult
             MessageBox.Show(e.Error.Message)
@@ -136,8 +136,8 @@ Public Class Form1
     End Function
 
     ''' <summary>
-    ''' Runs on the worker thread. Exceptions inside the Try are shown here and never reach e.Error,
-    ''' and the return value is always 0.
+    ''' Runs on the worker thread, so the text boxes are read through Invoke. A failure reports 100
+    ''' and is passed on to e.Error; the return value is always 0.
     ''' </summary>
     Private Function AllCsvExport(ByRef worker As System.ComponentModel.BackgroundWorker) As Integer
 
@@ -149,17 +149,15 @@ Public Class Form1
         Dim clsdecrypt As New Util
         ' The folder is named by the current date, so a second run on the same day writes into the
         ' same folder.
-        Dim OutputPath As String = Path.Combine(txt_csv_output_path.Text, Now.ToString("yyyyMMdd"))
-        Dim cnn As BaseQuery
-
-        ' This is built before the Try, so a failure here or in GetPassword ends DoWork with
-        ' e.Error set, and 100 is never reported.
-        cnn = New BaseQuery("garribex_db",
-                            txtInstance.Text,
-                            clsdecrypt.GetPassword(txt_garribex_path.Text),
-                            "")
+        Dim OutputPath As String = Path.Combine(CStr(Invoke(New Func(Of String)(Function() txt_csv_output_path.Text))), Now.ToString("yyyyMMdd"))
+        Dim cnn As BaseQuery = Nothing
 
         Try
+            cnn = New BaseQuery("garribex_db",
+                                CStr(Invoke(New Func(Of String)(Function() txtInstance.Text))),
+                                clsdecrypt.GetPassword(CStr(Invoke(New Func(Of String)(Function() txt_garribex_path.Text)))),
+                                "")
+
             If IO.Directory.Exists(OutputPath) = False Then
 
                 'フォルダの作成
@@ -264,9 +262,9 @@ Public Class Form1
         Catch ex As Exception
             ' This also reports 100 so the buttons come back after a caught failure.
             worker.ReportProgress(100)                      'プログレスバーの進捗
-            MsgBox(ex.Message, vbInformation, "お客様情報管理ソフト-エクスポートツール")
+            Throw
         Finally
-            cnn.Close()
+            If cnn IsNot Nothing Then cnn.Close()
 
         End Try
 

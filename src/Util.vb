@@ -7,11 +7,12 @@ Public Class Util
         If (File.Exists(BasePath)) Then
             ' Encoding.Unicode is UTF-16 little-endian; a byte order mark in the file takes
             ' precedence.
-            Dim Reader As StreamReader = New StreamReader(BasePath, System.Text.Encoding.Unicode)
-            ' Only the first line is read; an empty file returns Nothing.
-            Dim PassWord As String = Reader.ReadLine()
+            Using Reader As StreamReader = New StreamReader(BasePath, System.Text.Encoding.Unicode)
+                ' Only the first line is read; an empty file returns Nothing.
+                Dim PassWord As String = Reader.ReadLine()
 
-            Return PassWord
+                Return PassWord
+            End Using
         Else
             ' A missing file is an error rather than a blank password.
             Throw New ApplicationException("パスワードがありません。")
@@ -333,8 +334,8 @@ Public Class Util
             Return True
         End If
 
-        ' An optional leading minus followed only by ASCII digits.
-        Dim num_reg As New Regex("^[-]?[1-9]*[0-9]*$")
+        ' An optional leading minus followed by one or more ASCII digits.
+        Dim num_reg As New Regex("^[-]?[1-9]*[0-9]+$")
         Dim match_jikosei As Match = num_reg.Match(num)
         If Not match_jikosei.Success Then
             boolReturn = False

@@ -56,57 +56,59 @@ Public Class clsCreateCsvFile
             Dim TextEnc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
             ' False means any existing file with the same name is overwritten rather than appended
             ' to.
-            Dim sw As New StreamWriter(output_csv_path, False, TextEnc)
+            Using sw As New StreamWriter(output_csv_path, False, TextEnc)
 
-            'タイトル行出力
-            Dim count As Integer
-            For count = 0 To titles.Length - 1
-                ' The last cell ends the line with CRLF instead of a comma.
-                If count <> titles.Length - 1 Then
-                    sw.Write(getWriteString(titles(count), "") & ",")
-                Else
-                    sw.Write(getWriteString(titles(count), "") & vbCrLf)
-                End If
-            Next
-
-            'DATA行出力
-            Dim DataCount As Integer
-            ' The data width comes from the result table, not from the header array. Both must
-            ' list the same number of columns in the same order.
-            Dim ColmnCount As Integer = ds.Tables(0).Columns.Count
-            Dim dr As DataRow
-
-
-            For DataCount = 0 To ds.Tables(0).Rows.Count - 1
-                dr = ds.Tables(0).Rows(DataCount)
-
-                For count = 0 To ColmnCount - 1
-                    If count <> ColmnCount - 1 Then
-                        sw.Write(getWriteString(dr(count), ds.Tables(0).Columns(count).ColumnName) & ",")
+                'タイトル行出力
+                Dim count As Integer
+                For count = 0 To titles.Length - 1
+                    ' The last cell ends the line with CRLF instead of a comma.
+                    If count <> titles.Length - 1 Then
+                        sw.Write(getWriteString(titles(count), "") & ",")
                     Else
-                        sw.Write(getWriteString(dr(count), ds.Tables(0).Columns(count).ColumnName) & vbCrLf)
+                        sw.Write(getWriteString(titles(count), "") & vbCrLf)
                     End If
                 Next
-            Next
 
-            ' Close flushes the buffered text. Nothing reaches the file before this call.
-            sw.Close()
+                'DATA行出力
+                Dim DataCount As Integer
+                ' The data width comes from the result table, not from the header array. Both must
+                ' list the same number of columns in the same order.
+                Dim ColmnCount As Integer = ds.Tables(0).Columns.Count
+                Dim dr As DataRow
+
+
+                For DataCount = 0 To ds.Tables(0).Rows.Count - 1
+                    dr = ds.Tables(0).Rows(DataCount)
+
+                    For count = 0 To ColmnCount - 1
+                        If count <> ColmnCount - 1 Then
+                            sw.Write(getWriteString(dr(count), ds.Tables(0).Columns(count).ColumnName) & ",")
+                        Else
+                            sw.Write(getWriteString(dr(count), ds.Tables(0).Columns(count).ColumnName) & vbCrLf)
+                        End If
+                    Next
+                Next
+
+                ' Close flushes the buffered text. Nothing reaches the file before this call.
+                sw.Close()
+            End Using
         Else
             Dim TextEnc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
-            Dim sw As New StreamWriter(output_csv_path, False, TextEnc)
+            Using sw As New StreamWriter(output_csv_path, False, TextEnc)
 
-            'タイトル行出力
-            Dim count As Integer
-            For count = 0 To titles.Length - 1
+                'タイトル行出力
+                Dim count As Integer
+                For count = 0 To titles.Length - 1
 
-                If count <> titles.Length - 1 Then
-                    sw.Write(getWriteString(titles(count), "") & ",")
-                Else
-                    sw.Write(getWriteString(titles(count), "") & vbCrLf)
-                End If
+                    If count <> titles.Length - 1 Then
+                        sw.Write(getWriteString(titles(count), "") & ",")
+                    Else
+                        sw.Write(getWriteString(titles(count), "") & vbCrLf)
+                    End If
 
-            Next
-            sw.Close()
+                Next
+                sw.Close()
+            End Using
         End If
         Return result
     End Function

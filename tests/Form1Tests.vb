@@ -68,7 +68,8 @@ Public Class Form1Tests
             form.txt_garribex_path.Text = Database.NewOutputFolder()
             Assert.Equal({"パスワードがありません。", "CSVファイルへエクスポートが完了できませんでした。"},
                          AnswerDialogs(AddressOf form.btn_csv_output.PerformClick, 2))
-            Assert.True(form.BtnEnd.Enabled)
+            Assert.True(form.BtnEnd.Enabled AndAlso form.btn_csv_output.Enabled AndAlso form.btn_set_out_path.Enabled)
+            Assert.Same(Cursors.Default, form.Cursor)
         End Using
     End Sub
 
@@ -81,6 +82,7 @@ Public Class Form1Tests
             form.txt_garribex_path.Text = mDatabase.TcmsFolder
             Dim messages = AnswerDialogs(AddressOf form.btn_csv_output.PerformClick, 2)
             Assert.Contains("no such table: TBL_MEMO", messages(0))
+            Assert.Equal("CSVファイルへエクスポートが完了できませんでした。", messages(1))
             Assert.True(form.btn_csv_output.Enabled)
         End Using
         Dim log = Path.Combine(output, Now.ToString("yyyyMMdd"), DateString.Replace("-", "") & ".txt")

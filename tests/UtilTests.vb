@@ -3,6 +3,15 @@ Public Class UtilTests
     Private ReadOnly mUtil As New SelraVel.Util()
 
     <Fact>
+    Public Sub ThePasswordIsTheFirstLineAndTheFileIsLeftFree()
+        Dim folder = Database.NewOutputFolder()
+        Dim file = Path.Combine(folder, "tcmsdata")
+        IO.File.WriteAllText(file, "secret" & vbCrLf & "other", Text.Encoding.Unicode)
+        Assert.Equal("secret", mUtil.GetPassword(folder))
+        IO.File.WriteAllText(file, "changed", Text.Encoding.Unicode)
+    End Sub
+
+    <Fact>
     Public Sub PostcodeChecks()
         Assert.True(mUtil.CheckZipCodeFormat("123-4567", True))
         Assert.False(mUtil.CheckZipCodeFormat("1234567", True))
