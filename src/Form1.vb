@@ -40,10 +40,9 @@ Public Class Form1
         Me.Cursor = Cursors.WaitCursor
         ' A False argument disables both the folder and output buttons. They are enabled again
         ' only when 100 is reported.
-        Call LockForCsvExport(False)             '各種操作ロック解除
+        Call LockForCsvExport(False)             '各種操作ロック
 
         ' The close box and BtnEnd stay off during the run and come back in RunWorkerCompleted.
-        Me.ControlBox = False   'フォーム上の閉じるボタン使用不可にする
         Me.ControlBox = False   'フォーム上の閉じるボタン使用不可にする
         BtnEnd.Enabled = False  '終了ボタン使用不可
         ' RunWorkerAsync throws if the worker is still busy, so the start button must stay
@@ -84,7 +83,7 @@ Public Class Form1
         If e.ProgressPercentage = 100 Then
             'カーソルを元に戻す
             Me.Cursor = Cursors.Default
-            '各種操作ロック
+            '各種操作ロック解除
             LockForCsvExport(True)
         End If
     End Sub
@@ -123,13 +122,13 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' IsLock is written straight to Enabled, so True enables the buttons and False disables them.
+    ''' IsEnabled is written straight to Enabled, so True enables the buttons and False disables them.
     ''' </summary>
-    Private Function LockForCsvExport(ByVal IsLock As Boolean) As Boolean
+    Private Function LockForCsvExport(ByVal IsEnabled As Boolean) As Boolean
 
-        btn_set_out_path.Enabled = IsLock       '出力先指定ボタン
+        btn_set_out_path.Enabled = IsEnabled    '出力先指定ボタン
 
-        btn_csv_output.Enabled = IsLock         '出力ボタン
+        btn_csv_output.Enabled = IsEnabled      '出力ボタン
 
 
         Return True
@@ -146,7 +145,7 @@ Public Class Form1
         ' reported value past 100, which the progress bar rejects.
         Dim CsvFileCount As Integer = 17
 
-        Dim clsdecrypt As New Util
+        Dim clsUtil As New Util
         ' The folder is named by the current date, so a second run on the same day writes into the
         ' same folder.
         Dim OutputPath As String = Path.Combine(CStr(Invoke(New Func(Of String)(Function() txt_csv_output_path.Text))), Now.ToString("yyyyMMdd"))
@@ -155,7 +154,7 @@ Public Class Form1
         Try
             cnn = New BaseQuery("garribex_db",
                                 CStr(Invoke(New Func(Of String)(Function() txtInstance.Text))),
-                                clsdecrypt.GetPassword(CStr(Invoke(New Func(Of String)(Function() txt_garribex_path.Text)))),
+                                clsUtil.GetPassword(CStr(Invoke(New Func(Of String)(Function() txt_garribex_path.Text)))),
                                 "")
 
             If IO.Directory.Exists(OutputPath) = False Then
