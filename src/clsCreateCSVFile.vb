@@ -439,12 +439,12 @@ Public Class clsCreateCsvFile
                 ' Status codes are compared as the strings '1' to '6' and turned into the Japanese
                 ' progress labels. Any other value yields NULL and a blank field.
                 SQL += " CASE A.STATUS "
-                SQL += " WHEN '" & 1 & "' THEN '折衝中' "
-                SQL += " WHEN '" & 2 & "' THEN '受注' "
-                SQL += " WHEN '" & 3 & "' THEN '引渡し済' "
-                SQL += " WHEN '" & 4 & "' THEN '逸注' "
-                SQL += " WHEN '" & 5 & "' THEN '中止' "
-                SQL += " WHEN '" & 6 & "' THEN '延期' "
+                SQL += " WHEN '" & Definitions.eStatus.STATUS_NEGOTIATIONS & "' THEN '折衝中' "
+                SQL += " WHEN '" & Definitions.eStatus.STATUS_ORDER & "' THEN '受注' "
+                SQL += " WHEN '" & Definitions.eStatus.STATUS_DELIVERY & "' THEN '引渡し済' "
+                SQL += " WHEN '" & Definitions.eStatus.STATUS_CANCEL & "' THEN '逸注' "
+                SQL += " WHEN '" & Definitions.eStatus.STATUS_STOP & "' THEN '中止' "
+                SQL += " WHEN '" & Definitions.eStatus.STATUS_DEFERMENT & "' THEN '延期' "
                 SQL += " END AS STATUS, "
                 SQL += " E.ORDER_DATE, "
                 SQL += " E.CONSTRUCTION_DATE, "
@@ -466,7 +466,7 @@ Public Class clsCreateCsvFile
                 SQL += " E.MEMO AS ORDER_MEMO, "
                 ' The delivery date is exported only for status '3'. Otherwise the field is blank
                 ' even if a date is stored.
-                SQL += " CASE WHEN A.STATUS = '" & 3 & "' THEN A.DELIVERY_DATE ELSE NULL END AS DELIVERY_DATE, "
+                SQL += " CASE WHEN A.STATUS = '" & Definitions.eStatus.STATUS_DELIVERY & "' THEN A.DELIVERY_DATE ELSE NULL END AS DELIVERY_DATE, "
                 SQL += " A.DELIVERY_MEMO, "
                 SQL += " F.CANCEL_KIND, "
                 SQL += " F.CANCEL_DATE, "
@@ -475,8 +475,8 @@ Public Class clsCreateCsvFile
                 ' Status '5' takes the stop record and every other status takes the postponement
                 ' record. Because H only joins when the status is '6', all other statuses leave
                 ' both columns blank.
-                SQL += " CASE WHEN A.STATUS = '" & 5 & "' THEN G.STOP_DATE ELSE H.POSTPONEMENT_DATE END AS STOP_POSTPONEMENT_DATE, "
-                SQL += " CASE WHEN A.STATUS = '" & 5 & "' THEN G.STOP_REASON ELSE H.POSTPONEMENT_REASON END AS STOP_POSTPONEMENT_REASON "
+                SQL += " CASE WHEN A.STATUS = '" & Definitions.eStatus.STATUS_STOP & "' THEN G.STOP_DATE ELSE H.POSTPONEMENT_DATE END AS STOP_POSTPONEMENT_DATE, "
+                SQL += " CASE WHEN A.STATUS = '" & Definitions.eStatus.STATUS_STOP & "' THEN G.STOP_REASON ELSE H.POSTPONEMENT_REASON END AS STOP_POSTPONEMENT_REASON "
                 SQL += " FROM "
                 SQL += " TBL_BUSINESS AS A "
                 SQL += " LEFT JOIN TBL_ESTIMATE AS B ON A.BUSINESS_CD = B.BUSINESS_CD "
@@ -488,8 +488,8 @@ Public Class clsCreateCsvFile
                 SQL += " LEFT JOIN TBL_CANCEL AS F ON A.BUSINESS_CD = F.BUSINESS_CD "
                 ' The status condition inside the join keeps stop and postponement rows from
                 ' attaching to businesses in any other state.
-                SQL += " LEFT JOIN TBL_STOP AS G ON A.BUSINESS_CD = G.BUSINESS_CD AND A.STATUS = '" & 5 & "' "
-                SQL += " LEFT JOIN TBL_POSTPONEMENT AS H ON A.BUSINESS_CD = H.BUSINESS_CD AND A.STATUS = '" & 6 & "' "
+                SQL += " LEFT JOIN TBL_STOP AS G ON A.BUSINESS_CD = G.BUSINESS_CD AND A.STATUS = '" & Definitions.eStatus.STATUS_STOP & "' "
+                SQL += " LEFT JOIN TBL_POSTPONEMENT AS H ON A.BUSINESS_CD = H.BUSINESS_CD AND A.STATUS = '" & Definitions.eStatus.STATUS_DEFERMENT & "' "
                 SQL += " LEFT JOIN TBL_NAME AS I ON I.NAME_DIV = 'JNK' AND A.INQUIRY_DIV = I.NAME "
                 SQL += " LEFT JOIN TBL_MST_RANK AS J ON A.RANK = J.RANK_NAME "
                 SQL += " LEFT JOIN TBL_NAME AS K ON K.NAME_DIV = 'KJT' AND A.CONSTRUCTION_FORM = K.NAME "
