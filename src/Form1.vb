@@ -186,71 +186,71 @@ Public Class Form1
 
             ' One open connection is shared by all exports. The table order here is the order of
             ' the progress steps.
-            clsCsv.CreateCsvFile("chk_tbl_customer")                    ' お客様情報
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_CUSTOMER)             ' お客様情報
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_customer_family")             '家族
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_CUSTOMER_FAMILY)      '家族
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_customer_pet")                '愛ペット
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_CUSTOMER_PET)         '愛ペット
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_introducer")                  '紹介者
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_INTRODUCER)           '紹介者
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_customer_history")            '施工履歴
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_CUSTOMER_HISTORY)     '施工履歴
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_house")                       '物件　　
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_HOUSE)                '物件
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_diagnosis")                   '診断
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_DIAGNOSIS)            '診断
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_business")                    '営業
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_BUSINESS)             '営業
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_subcontractor")               '下請登録
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_SUBCONTRACTOR)        '下請登録
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_appliance")                   '施設・機器
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_APPLIANCE)            '施設・機器
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_mst_group")                   'グループマスター
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_MST_GROUP)            'グループマスター
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_mst_person")                  '担当者マスター
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_MST_PERSON)           '担当者マスター
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_mst_rank")                    'ランクマスター
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_MST_RANK)             'ランクマスター
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_mst_subcontractor")           '協力会社マスタ
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_MST_SUBCONTRACTOR)    '協力会社マスタ
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_mst_product")                 '施工商品マスター
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_MST_PRODUCT)          '施工商品マスター
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_name")                        'お名前マスター
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_NAME)                 'お名前マスター
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 
-            clsCsv.CreateCsvFile("chk_tbl_memo")                        'メモマスター
+            clsCsv.CreateCsvFile(clsCreateCsvFile.cProcType.PROC_TYPE_TBL_MEMO)                 'メモマスター
             worker.ReportProgress(value)                    'プログレスバーの進捗
             value = value + addValue
 

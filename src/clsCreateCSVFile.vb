@@ -9,9 +9,8 @@ Public Class clsCreateCsvFile
     'データエクスポート画面のプロシージャタイプ定数格納クラス
     Public Class cProcType
         ''' <summary>
-        ''' These values are the same literals used in the Case labels of getDataSetByProc and
-        ''' getCsvFileFullName. A value changed here must be changed in both places, or the export
-        ''' falls through every Case.
+        ''' Form1 passes these to CreateCsvFile, and getDataSetByProc and getCsvFileFullName select
+        ''' the query and the file by them.
         ''' </summary>
         Public Const PROC_TYPE_TBL_CUSTOMER As String = "chk_tbl_customer"
         Public Const PROC_TYPE_TBL_CUSTOMER_FAMILY As String = "chk_tbl_customer_family"
@@ -113,12 +112,12 @@ Public Class clsCreateCsvFile
         Return result
     End Function
 
-    Private Function getDataSetByProc(proc_type As Object) As DataSet
+    Private Function getDataSetByProc(proc_type As String) As DataSet
         Dim ds As DataSet = New DataSet()
         Dim SQL As String = ""
 
         Select Case proc_type
-            Case "chk_tbl_customer"
+            Case cProcType.PROC_TYPE_TBL_CUSTOMER
                 SQL = ""
                 SQL += " SELECT "
                 SQL += " A.CUSTOMER_CD, "
@@ -174,7 +173,7 @@ Public Class clsCreateCsvFile
                 SQL += " GROUP BY A.CUSTOMER_CD, A.NAME, A.NAME_KANA, A.ZIP_CODE, A.ADDRESS1, A.ADDRESS2, A.PHONE, A.MOBILE, A.FAX, A.MAIL, A.BIRTHDAY, A.SEX, A.CORPORATION_KIND, A.RANK, A.ATTRIBUTE, A.ATTRIBUTE1, A.ATTRIBUTE2, A.SALESMAN_GROUP_CD, A.SALESMAN_GROUP_NAME, A.SALESMAN_CD, A.SALESMAN_NAME, A.MEMO, B.OCCUPATION, B.COMPANY_NAME, B.SECTION, B.POST, B.ZIP_CODE, B.ADDRESS1, B.ADDRESS2, B.PHONE, B.DIRECT_TEL, B.FAX, B.MAIL, B.MEMO "
                 SQL += " ORDER BY A.CUSTOMER_CD ASC"
 
-            Case "chk_tbl_customer_family"
+            Case cProcType.PROC_TYPE_TBL_CUSTOMER_FAMILY
                 SQL = ""
                 SQL += " SELECT "
                 SQL += " A.CUSTOMER_CD, "
@@ -210,7 +209,7 @@ Public Class clsCreateCsvFile
                 SQL += " LEFT JOIN TBL_JOB AS B ON A.CUSTOMER_CD = B.CUSTOMER_CD AND A.FAMILY_CD = B.FAMILY_CD "
                 SQL += " ORDER BY A.CUSTOMER_CD ASC, A.FAMILY_CD ASC"
 
-            Case "chk_tbl_customer_pet"
+            Case cProcType.PROC_TYPE_TBL_CUSTOMER_PET
                 SQL = ""
                 SQL += " SELECT "
                 SQL += " A.CUSTOMER_CD, "
@@ -221,7 +220,7 @@ Public Class clsCreateCsvFile
                 SQL += " TBL_CUSTOMER_PET AS A"
                 SQL += " ORDER BY A.CUSTOMER_CD, A.PET_CD"
 
-            Case "chk_tbl_introducer"
+            Case cProcType.PROC_TYPE_TBL_INTRODUCER
                 SQL = ""
                 SQL += "  SELECT "
                 SQL += " A.CUSTOMER_CD, "
@@ -293,7 +292,7 @@ Public Class clsCreateCsvFile
                 ' unqualified.
                 SQL += " ORDER BY CUSTOMER_CD ASC, INTRODUCER_CD ASC"
 
-            Case "chk_tbl_customer_history"
+            Case cProcType.PROC_TYPE_TBL_CUSTOMER_HISTORY
                 SQL = ""
                 SQL += " SELECT                 "
                 SQL += " A.CUSTOMER_CD, "
@@ -318,7 +317,7 @@ Public Class clsCreateCsvFile
                 SQL += " GROUP BY A.CUSTOMER_CD, A.HISTORY_CD, A.BUSINESS_DATE, A.BUSINESS_KIND, A.SUBJECT, A.SALESMAN_GROUP_NAME, A.SALESMAN, A.MEMO "
                 SQL += " ORDER BY A.CUSTOMER_CD ASC, A.HISTORY_CD ASC"
 
-            Case "chk_tbl_house"
+            Case cProcType.PROC_TYPE_TBL_HOUSE
                 SQL = ""
                 SQL += " SELECT "
                 SQL += " A.HOUSE_CD, "
@@ -361,7 +360,7 @@ Public Class clsCreateCsvFile
                 SQL += " GROUP BY A.HOUSE_CD, A.CUSTOMER_CD, A.HOUSE_NAME, A.ZIP_CODE, A.ADDRESS, A.ADDRESS2, A.PHONE, A.FAX, A.POSSESSION, A.BUILDING_TYPE, A.MAKER, A.BUILDING_STRUCTURE, A.BUILD_YEARS, A.LAYOUT, A.LAND_AREA, A.LAND_UNIT, A.BUILDING_AREA, A.BUILDING_UNIT, A.PARKING, A.MEMO, A.COMMON_ID "
                 SQL += " ORDER BY A.CUSTOMER_CD ASC, A.HOUSE_CD ASC"
 
-            Case "chk_tbl_diagnosis"
+            Case cProcType.PROC_TYPE_TBL_DIAGNOSIS
                 SQL = ""
                 SQL += " SELECT "
                 SQL += " A.HOUSE_CD, "
@@ -390,7 +389,7 @@ Public Class clsCreateCsvFile
                 SQL += " GROUP BY A.HOUSE_CD, A.SEQUENCE_NUM, A.CUSTOMER_CD, A.DIAGNOSIS_DATE, A.DIAGNOSIS_GROUP_NAME, A.DIAGNOSIS_PERSON, A.TOP_CLASS, A.BOTTOM_CLASS, A.CONTENTS "
                 SQL += " ORDER BY A.CUSTOMER_CD, A.HOUSE_CD, A.SEQUENCE_NUM"
 
-            Case "chk_tbl_business"
+            Case cProcType.PROC_TYPE_TBL_BUSINESS
                 SQL = ""
                 SQL += " SELECT "
                 SQL += " A.BUSINESS_CD, "
@@ -502,7 +501,7 @@ Public Class clsCreateCsvFile
                 SQL += " GROUP BY A.BUSINESS_CD, A.HOUSE_CD, A.CUSTOMER_CD, C.NAME, C.PHONE, D.PHONE, A.RECEPTIONIST_DATE, A.RECEPTIONIST_CD, A.RECEPTIONIST_NAME, A.RECEPTIONIST_GROUP_CD, A.RECEPTIONIST_GROUP_NAME, A.SALESMAN_CD, A.SALESMAN_NAME, A.SALESMAN_GROUP_CD, A.SALESMAN_GROUP_NAME, A.INQUIRY_DIV, A.RANK, A.CONSTRUCTION_FORM, A.MEMO, A.INVESTIGATION_DATE, A.INVESTIGATION_PERSON, A.INVESTIGATION_GROUP_NAME, A.INVESTIGATION_MEMO, B.CONSTRUCTION_NAME, B.ESTIMATE_DATE, B.ESTIMATOR, B.ESTIMATOR_GROUP_NAME, B.ORDER_EXPECTED_DATE, B.COMPLETION_EXPECTED_DATE, B.ESTIMATE_MONEY, B.COST, B.GROSS_MARGIN, B.GROSS_MARGIN_RATE, B.MEMO, A.STATUS, E.ORDER_DATE, E.CONSTRUCTION_DATE, E.EXPECTED_COMPLETION_DATE, E.EXPECTED_RECEIPT_DATE_1, E.RECEIPT_MONEY_1, E.EXPECTED_RECEIPT_DATE_2, E.RECEIPT_MONEY_2, E.EXPECTED_RECEIPT_DATE_3, E.RECEIPT_MONEY_3, E.EXPECTED_RECEIPT_DATE_4, E.RECEIPT_MONEY_4, E.EXPECTED_RECEIPT_DATE_5, E.RECEIPT_MONEY_5, E.LAST_ORDER_MONEY, E.COST, E.GROSS_MARGIN_MONEY, E.GROSS_MARGIN_RATE, E.MEMO, A.DELIVERY_DATE, A.DELIVERY_MEMO, F.CANCEL_KIND, F.CANCEL_DATE, F.COMPETITION, F.CANCEL_REASON, G.STOP_DATE, H.POSTPONEMENT_DATE, G.STOP_REASON, H.POSTPONEMENT_REASON "
                 SQL += " ORDER BY A.CUSTOMER_CD ASC, A.HOUSE_CD ASC, A.BUSINESS_CD ASC"
 
-            Case "chk_tbl_subcontractor"
+            Case cProcType.PROC_TYPE_TBL_SUBCONTRACTOR
                 SQL = ""
                 SQL += "  SELECT "
                 SQL += " C.BUSINESS_CD, "
@@ -531,7 +530,7 @@ Public Class clsCreateCsvFile
                 SQL += " GROUP BY C.BUSINESS_CD, C.SEQUENCE_NUM, A.HOUSE_CD, A.CUSTOMER_CD, B.CONSTRUCTION_NAME, C.GYOUSYU, C.SUBCONTRACTOR_NAME, C.PERSON, C.PHONE, C.ORDER_MONEY, C.MEMO"
                 SQL += " ORDER BY A.CUSTOMER_CD ASC, A.HOUSE_CD ASC, C.BUSINESS_CD ASC, C.SEQUENCE_NUM ASC"
 
-            Case "chk_tbl_appliance"
+            Case cProcType.PROC_TYPE_TBL_APPLIANCE
                 SQL = ""
                 SQL += " SELECT "
                 SQL += " B.BUSINESS_CD, "
@@ -556,7 +555,7 @@ Public Class clsCreateCsvFile
                 SQL += " GROUP BY B.BUSINESS_CD, B.SEQUENCE_NUM, A.HOUSE_CD, A.CUSTOMER_CD, B.PART, B.MAKER, B.APPLIANCE, B.ARTICLE_NAME, B.ARTICLE_NUM, B.COLOR, B.MEMO "
                 SQL += " ORDER BY A.CUSTOMER_CD ASC, A.HOUSE_CD ASC, B.BUSINESS_CD ASC, B.SEQUENCE_NUM ASC"
 
-            Case "chk_tbl_mst_group"
+            Case cProcType.PROC_TYPE_TBL_MST_GROUP
                 SQL = ""
                 SQL += " SELECT "
                 SQL += " A.GROUP_CD, "
@@ -565,7 +564,7 @@ Public Class clsCreateCsvFile
                 SQL += " TBL_MST_GROUP AS A "
                 SQL += " ORDER BY A.GROUP_CD ASC"
 
-            Case "chk_tbl_mst_person"
+            Case cProcType.PROC_TYPE_TBL_MST_PERSON
                 SQL = ""
                 SQL += " SELECT "
                 SQL += " A.PERSON_CD, "
@@ -579,7 +578,7 @@ Public Class clsCreateCsvFile
                 ' returns.
                 SQL += " TBL_MST_PERSON AS A "
 
-            Case "chk_tbl_mst_rank"
+            Case cProcType.PROC_TYPE_TBL_MST_RANK
                 SQL = ""
                 SQL += " SELECT "
                 ' Attribute keys 1, 2 and 3 become '00', '10' and '20', and any other key becomes
@@ -615,7 +614,7 @@ Public Class clsCreateCsvFile
                 ' '35', and all '3' codes come before any '4' code.
                 SQL += " ORDER BY RANK_CD ASC"
 
-            Case "chk_tbl_mst_subcontractor"
+            Case cProcType.PROC_TYPE_TBL_MST_SUBCONTRACTOR
                 SQL = ""
                 SQL += " SELECT "
                 SQL += " SUBCONTRACTOR_CD, "
@@ -631,7 +630,7 @@ Public Class clsCreateCsvFile
                 SQL += " FROM "
                 SQL += " TBL_MST_SUBCONTRACTOR "
 
-            Case "chk_tbl_mst_product"
+            Case cProcType.PROC_TYPE_TBL_MST_PRODUCT
                 SQL = ""
                 SQL += " SELECT "
                 SQL += " MAKER_NAME, "
@@ -645,7 +644,7 @@ Public Class clsCreateCsvFile
                 SQL += " FROM "
                 SQL += " TBL_MST_PRODUCT "
 
-            Case "chk_tbl_name"
+            Case cProcType.PROC_TYPE_TBL_NAME
                 SQL = ""
                 SQL += " SELECT "
                 ' Each row's code is NAME_DIV followed by SEQ, the same form as the *_CD columns
@@ -665,7 +664,7 @@ Public Class clsCreateCsvFile
                 ' excluded from A, so they appear only under their parent.
                 SQL += " (SELECT NAME_DIV, SEQ, DIV, NAME FROM TBL_NAME WHERE NAME_DIV = 'SMS' ) AS B ON A.SEQ = SUBSTRING(CAST(B.SEQ AS VARCHAR), 1, 2) AND A.NAME_DIV = 'SMD' "
 
-            Case "chk_tbl_memo"
+            Case cProcType.PROC_TYPE_TBL_MEMO
                 SQL = ""
                 SQL += " SELECT "
                 SQL += " A.BUSINESS_CD, "
@@ -694,7 +693,7 @@ Public Class clsCreateCsvFile
         Dim result As String = ""
 
         Select Case proc_type
-            Case "chk_tbl_customer"
+            Case cProcType.PROC_TYPE_TBL_CUSTOMER
                 ' The subfolder (顧客情報, 営業情報 or システム情報) must already exist under the output path,
                 ' because StreamWriter does not create directories.
                 result = mOutputPath + "\" + "顧客情報\顧客データ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
@@ -703,38 +702,38 @@ Public Class clsCreateCsvFile
                                               "メールアドレス", "生年月日", "性別", "個人法人種別", "コード（顧客ランク）", "顧客ランク", "優良顧客", "判定基準１", "判定基準２",
                                               "コード（担当者グループ名）", "担当者グループ名", "コード（担当者）", "担当者", "顧客に関するメモ",
                                               "職業種別", "会社名", "部門名", "役職", "郵便番号", "会社住所", "ビル名など", "勤務先電話番号", "直通", "FAX", "メールアドレス", "勤務先情報メモ"}
-            Case "chk_tbl_customer_family"
+            Case cProcType.PROC_TYPE_TBL_CUSTOMER_FAMILY
                 result = mOutputPath + "\" + "顧客情報\家族データ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"顧客コード", "家族コード", "家族氏名", "家族氏名カナ", "続柄", "生年月日", "年代", "入力時日付", "性別", "同居", "家族情報メモ",
                                            "職業種別", "会社名", "部門名", "役職", "郵便番号", "会社住所", "ビル名など", "電話番号", "直通電話番号", "FAX", "メールアドレス", "勤務先メモ"}
-            Case "chk_tbl_customer_pet"
+            Case cProcType.PROC_TYPE_TBL_CUSTOMER_PET
                 result = mOutputPath + "\" + "顧客情報\ペットデータ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"顧客コード", "ペットコード", "種類", "メモ"}
-            Case "chk_tbl_introducer"
+            Case cProcType.PROC_TYPE_TBL_INTRODUCER
                 result = mOutputPath + "\" + "顧客情報\紹介者データ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"顧客コード", "紹介者コード", "紹介者氏名", "紹介者氏名（カナ）", "郵便番号", "紹介者住所", "マンション名など",
                                         "電話番号1", "電話番号2", "FAX", "紹介者メモ", "職業種別", "会社名", "部門名", "役職", "勤務先郵便番号", "会社住所", "ビル名など",
                                         "勤務先電話番号", "勤務先直通電話", "FAX", "メールアドレス", "勤務先メモ"}
-            Case "chk_tbl_customer_history"
+            Case cProcType.PROC_TYPE_TBL_CUSTOMER_HISTORY
                 result = mOutputPath + "\" + "顧客情報\履歴データ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"顧客コード", "履歴コード", "営業年月日", "コード（販促種類）", "販促種類", "件名", "コード（担当者グループ名）", "担当者グループ名", "コード（担当者）", "担当者", "メモ"}
-            Case "chk_tbl_house"
+            Case cProcType.PROC_TYPE_TBL_HOUSE
                 result = mOutputPath + "\" + "顧客情報\物件データ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"物件コード", "顧客コード", "物件名", "物件郵便番号", "物件住所", "マンション名など", "物件電話番号", "物件FAX", "コード（所有形態）",
                                         "所有形態", "コード（建築形態）", "建築形態", "コード（ハウスメーカー）", "ハウスメーカー",
                                         "コード（建築構造）", "建築構造", "築年度", "コード（間取り）", "間取り", "土地面積", "コード（土地面積単位）", "土地面積単位",
                                         "建築面積", "コード（建築面積単位）", "建築面積単位", "駐車場台数", "物件メモ", "共通ID"}
-            Case "chk_tbl_diagnosis"
+            Case cProcType.PROC_TYPE_TBL_DIAGNOSIS
                 result = mOutputPath + "\" + "顧客情報\診断情報データ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"物件コード", "コード（診断）", "顧客コード", "診断日", "コード（診断担当者グループ名）", "診断担当者グループ名",
                                             "コード（診断担当者）", "診断担当者", "コード（診断項目(右)）", "診断項目(左)", "診断項目(右)", "内容"}
-            Case "chk_tbl_business"
+            Case cProcType.PROC_TYPE_TBL_BUSINESS
                 result = mOutputPath + "\" + "営業情報\引合データ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"業務コード", "物件コード", "顧客コード", "顧客氏名", "顧客電話番号1", "物件電話番号", "受付日",
@@ -750,41 +749,41 @@ Public Class clsCreateCsvFile
                                         "引渡し完了日", "引渡メモ",
                                         "逸注区分", "逸注日", "競合先", "逸注理由",
                                         "中止延期日", "中止延期理由"}
-            Case "chk_tbl_subcontractor"
+            Case cProcType.PROC_TYPE_TBL_SUBCONTRACTOR
                 result = mOutputPath + "\" + "営業情報\協力業者データ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"業務コード", "コード（工事）", "物件コード", "顧客コード", "工事名", "コード（業種）", "業種", "コード（施工業者）",
                                             "施工業者", "施工担当者", "電話番号", "発注金額", "協力業者メモ"}
-            Case "chk_tbl_appliance"
+            Case cProcType.PROC_TYPE_TBL_APPLIANCE
                 result = mOutputPath + "\" + "営業情報\器具データ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"業務コード", "コード（使用器具）", "物件コード", "顧客コード", "コード（部位）", "部位", "コード（メーカー）", "メーカー",
                                             "コード（器具）", "器具", "商品名", "品番", "色", "器具メモ"}
-            Case "chk_tbl_mst_group"
+            Case cProcType.PROC_TYPE_TBL_MST_GROUP
                 result = mOutputPath + "\" + "システム情報\グループマスタ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"グループコード", "グループ名"}
-            Case "chk_tbl_mst_person"
+            Case cProcType.PROC_TYPE_TBL_MST_PERSON
                 result = mOutputPath + "\" + "システム情報\担当者マスタ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"担当者コード", "所属グループ", "担当者名", "担当者名(カナ)", "非表示にする", "診断士登録No"}
-            Case "chk_tbl_mst_rank"
+            Case cProcType.PROC_TYPE_TBL_MST_RANK
                 result = mOutputPath + "\" + "システム情報\ランクマスタ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"ランクコード", "項目名", "ランク名称", "定義内容", "表示順"}
-            Case "chk_tbl_mst_subcontractor"
+            Case cProcType.PROC_TYPE_TBL_MST_SUBCONTRACTOR
                 result = mOutputPath + "\" + "システム情報\協力業者マスタ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"協力業者コード", "協力業者名", "カナ名", "郵便番号", "住所", "ビル名など", "電話番号", "ＦＡＸ", "携帯電話番号", "メールアドレス"}
-            Case "chk_tbl_mst_product"
+            Case cProcType.PROC_TYPE_TBL_MST_PRODUCT
                 result = mOutputPath + "\" + "システム情報\商品情報マスタ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"メーカー名称", "器具", "商品名", "品番", "簡易説明", "サイズ", "価格", "部位（エリア）"}
-            Case "chk_tbl_name"
+            Case cProcType.PROC_TYPE_TBL_NAME
                 result = mOutputPath + "\" + "システム情報\名称マスタ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"名称コード", "マスタ名称", "名称１", "名称２"}
-            Case "chk_tbl_memo"
+            Case cProcType.PROC_TYPE_TBL_MEMO
                 result = mOutputPath + "\" + "営業情報\商談メモ_" + Now.ToString("yyyyMMddHHmmss") + ".csv"
                 '出力タイトル行
                 title_array = New String() {"業務コード", "連番", "入力日", "メモ", "次のアクション"}
