@@ -295,8 +295,8 @@ Public Class Util
 
         ' ASCII digits only, with no sign or decimal point; IgnoreCase has no effect on digits.
         Dim num_reg As New Regex("\A[0-9]+\Z", RegexOptions.IgnoreCase)
-        Dim match_jikosei As Match = num_reg.Match(num)
-        If Not match_jikosei.Success Then
+        Dim num_match As Match = num_reg.Match(num)
+        If Not num_match.Success Then
             boolReturn = False
         Else
             boolReturn = True
@@ -316,8 +316,8 @@ Public Class Util
         ' Digits with at most one decimal point and no sign; either side of the point may be
         ' empty, so "12." and ".5" pass.
         Dim num_reg As New Regex("^[0-9]*(\.[0-9]*)?$", RegexOptions.IgnoreCase)
-        Dim match_jikosei As Match = num_reg.Match(flow)
-        If Not match_jikosei.Success Then
+        Dim num_match As Match = num_reg.Match(flow)
+        If Not num_match.Success Then
             boolReturn = False
         Else
             boolReturn = True
@@ -336,8 +336,8 @@ Public Class Util
 
         ' An optional leading minus followed by one or more ASCII digits.
         Dim num_reg As New Regex("^[-]?[1-9]*[0-9]+$")
-        Dim match_jikosei As Match = num_reg.Match(num)
-        If Not match_jikosei.Success Then
+        Dim num_match As Match = num_reg.Match(num)
+        If Not num_match.Success Then
             boolReturn = False
         Else
             boolReturn = True
@@ -405,20 +405,20 @@ Public Class Util
 
     Public Function CheckGeneration(ByRef generation As String) As String
         Dim returnGeneration As Integer
-        Dim nowYear As String = Now.Year
+        Dim nowYear As Integer = Now.Year
 
         ' Non-numeric text, blank, Nothing and the exact text "0" all fall back to the previous
         ' year.
         If IsNumeric(generation) Then
             If generation = "0" Then
-                returnGeneration = CInt(nowYear) - 1
+                returnGeneration = nowYear - 1
             Else
                 ' A numeric value is taken as the year itself; numeric text beyond Integer range
                 ' makes CInt throw OverflowException.
                 returnGeneration = CInt(generation)
             End If
         Else
-            returnGeneration = CInt(nowYear) - 1
+            returnGeneration = nowYear - 1
         End If
 
         Return returnGeneration.ToString
@@ -426,18 +426,18 @@ Public Class Util
 
     Public Function GetGeneration(ByRef nendai As String) As String
         Dim returnGeneration As Integer
-        Dim nowYear As String = Now.Year
+        Dim nowYear As Integer = Now.Year
 
         If IsNumeric(nendai) Then
             If nendai = "0" Then
-                returnGeneration = CInt(nowYear) - 1
+                returnGeneration = nowYear - 1
             Else
                 ' nendai is a count of years back from the current year. Only the exact text "0"
                 ' maps to last year, so "00" gives the current year; CInt rounds "2.5" to 2.
-                returnGeneration = CInt(nowYear) - CInt(nendai)
+                returnGeneration = nowYear - CInt(nendai)
             End If
         Else
-            returnGeneration = CInt(nowYear) - 1
+            returnGeneration = nowYear - 1
         End If
 
         Return returnGeneration.ToString
@@ -592,8 +592,8 @@ Public Class Util
 
         '半角英数字(1文字以上)
         Dim anknum_reg As New Regex("^[0-9A-Za-z]+$")
-        Dim match_jikosei As Match = anknum_reg.Match(chTarget)
-        If Not match_jikosei.Success Then
+        Dim anknum_match As Match = anknum_reg.Match(chTarget)
+        If Not anknum_match.Success Then
             Return False
         End If
 
