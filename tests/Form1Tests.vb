@@ -92,12 +92,13 @@ Public Class Form1Tests
     <Fact>
     Public Sub EndClosesTheProgram()
         Dim start As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SelraVel.exe") & """") With {.UseShellExecute = False}
+        Dim before = Xdotool("search --onlyvisible --name .").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
         Using program = Process.Start(start)
             Dim button As String = Nothing
             Dim deadline = Now.AddSeconds(30)
             While button Is Nothing AndAlso Now < deadline
                 Threading.Thread.Sleep(500)
-                button = Xdotool("search --onlyvisible --name .").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).
+                button = Xdotool("search --onlyvisible --name .").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Except(before).
                     FirstOrDefault(Function(window) Xdotool("getwindowname " & window).Trim() = "終了")
             End While
             Xdotool("mousemove --window " & button & " 20 10 click 1")
